@@ -282,7 +282,7 @@ Imports System.Xml.Serialization
             Dim i As Image = pUserDef_FunctionTreeIconImageSmall
             pUserDef_FunctionTreeIconImageSmall = value
             ' Raised on every set, even when the same image is assigned again.
-            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", i, pUserDef_FunctionDescription)
+            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", i, pUserDef_FunctionTreeIconImageSmall)
         End Set
     End Property
 
@@ -299,7 +299,7 @@ Imports System.Xml.Serialization
         Set(value As Image)
             Dim i As Image = pUserDef_FunctionTreeIconImageLarge
             pUserDef_FunctionTreeIconImageLarge = value
-            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", i, pUserDef_FunctionDescription)
+            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", i, pUserDef_FunctionTreeIconImageLarge)
         End Set
     End Property
 
@@ -316,7 +316,7 @@ Imports System.Xml.Serialization
             Dim i As Boolean = pUserDef_RibbonIconSizeLarge
             pUserDef_RibbonIconSizeLarge = value
             ' Raised on every set, even when the value does not change.
-            RaiseEvent ValuesChanged("UserDef_RibbonIconSizeLarge", i, pUserDef_FunctionDescription)
+            RaiseEvent ValuesChanged("UserDef_RibbonIconSizeLarge", i, pUserDef_RibbonIconSizeLarge)
         End Set
     End Property
 
