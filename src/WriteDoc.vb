@@ -195,6 +195,7 @@ Public Class WriteDoc
         ' Runs only after the file is saved and closed. If an exception occurs earlier, the
         ' elements stay in the list.
         CBoxBase.ClearReportElements()
+        If pOverrides_ResetAfterReport Then resetOverrides()
         ' Starten
         Dim psi As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo()
         psi.FileName = documentFilename
