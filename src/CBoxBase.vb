@@ -21,6 +21,14 @@ Imports System.Xml.Serialization
     ''' </summary>
     Public Shared ReportElements As List(Of CheckResult) = Nothing
 
+    ''' <summary>
+    ''' This initializer also runs during base construction and copies AcScriptItemName once,
+    ''' before the name field below, which starts from it.
+    ''' Overriding only AcScriptItemName later does not change this value.
+    ''' </summary>
+    <Browsable(False), XmlIgnore(), Category("Global")>
+    Public Overridable ReadOnly Property AcScriptItemName_DISPLAY As String = AcScriptItemName
+
     'basic editable config-data that should be stored in INI file and reloaded after reset-INI-file from templates
     Private pUserDef_FunctionName As String = AcScriptItemName_DISPLAY
     ''' <summary>
@@ -50,13 +58,6 @@ Imports System.Xml.Serialization
     Public pActivationTested As Boolean = False
     <XmlIgnore()> <Category("Global"), Browsable(False)>
     Public pIsActivated As Boolean = False
-
-    ''' <summary>
-    ''' This initializer also runs during base construction and copies AcScriptItemName once.
-    ''' Overriding only AcScriptItemName later does not change this value.
-    ''' </summary>
-    <Browsable(False), XmlIgnore(), Category("Global")>
-    Public Overridable ReadOnly Property AcScriptItemName_DISPLAY As String = AcScriptItemName
 
     <Browsable(False)>
     Public Overridable ReadOnly Property isActive() As Boolean
