@@ -1535,6 +1535,8 @@ Public Class CBoxToolsCAD
 
                         'if file not in cache then abgleich /init. vorbereiten/erstellen
                         If Not retCached Then
+                            ' A re-read starts from empty lists, so names gone from the file are gone from the cache.
+                            mySharedInstance = New TemplateDrawingInfo
                             If Not mySharedInstance Is Nothing Then
                                 retCached = mySharedInstance.fillCache(TemplateDwgName)
                             End If
