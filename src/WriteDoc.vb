@@ -337,7 +337,7 @@ Public Class WriteDoc
                 Dim textRun As Run = para.AppendChild(Of Run)(New Run())
                 If handleLnk <> String.Empty Then
                     textRun.Append(New Text("Handle: "))
-                    textRun.Append(GetHyperlink(doc, handleLnk, handle))
+                    para.Append(GetHyperlink(doc, handleLnk, handle))
                 Else
                     textRun.Append(New Text("Handle: " + handle))
                 End If
@@ -584,10 +584,10 @@ Public Class WriteDoc
                     tr2.Append(tc2)
                     ' Add blanks to end of this row
                     For iword = 1 To table.Columns.Count - 1
-                        ' Copying tc2's XML gives each continuation cell the paragraph a cell must
-                        ' contain. Its cell properties are then replaced so the cell continues the
-                        ' merge started by tc2 rather than restarting it.
-                        Dim tcsub = New TableCell(tc2.OuterXml)
+                        ' Each continuation cell gets the empty paragraph a cell must contain, and
+                        ' cell properties that continue the merge started by tc2 rather than
+                        ' restarting it.
+                        Dim tcsub = New TableCell(New Paragraph())
                         tcsub.TableCellProperties = New TableCellProperties()
                         ' Continue the merged cell
                         tcsub.TableCellProperties.HorizontalMerge = New HorizontalMerge()
@@ -630,7 +630,7 @@ Public Class WriteDoc
                                             pngPart.FeedData(imageStream)
                                             imageStream.Close()
                                         End Using
-                                        AddImageToBody(doc, cellRun, mainPart.GetIdOfPart(pngPart), loImage.Width / loImage.Height, Nothing, ImageSizePercent)
+                                        AddImageToBody(doc, tc1, mainPart.GetIdOfPart(pngPart), loImage.Width / loImage.Height, Nothing, ImageSizePercent)
                                     End If
                                 End If
                             Else
@@ -639,7 +639,7 @@ Public Class WriteDoc
                                 lnkColumnName = "lnk_" & dc.ColumnName.ToLower
                                 ' Nur Lnk. hinzufügen, falls der nicht Leer ist!
                                 If columnNameList.Contains(lnkColumnName) AndAlso dr.Item(lnkColumnName).ToString <> String.Empty Then
-                                    cellRun.Append(GetHyperlink(doc, dr.Item(lnkColumnName).ToString, dr.Item(dc.ColumnName).ToString))
+                                    p.Append(GetHyperlink(doc, dr.Item(lnkColumnName).ToString, dr.Item(dc.ColumnName).ToString))
                                 Else
                                     cellRun.Append(New Text(dr.Item(dc.ColumnName).ToString))
                                 End If
