@@ -108,7 +108,7 @@ Public Class CadTests
                 Assert.Equal("Bench", bench.Name)
                 Assert.Single(bench.Cast(Of ObjectId))
                 Assert.Equal(bench.ObjectId, CBoxToolsCAD.getBlockDefByBlockName("Bench", False, False, db, tr))
-                Dim result As ObjectId
+                Dim result As ObjectId = ObjectId.Null
                 Dim said As String = CommandLine(Sub() result = CBoxToolsCAD.getBlockDefByBlockName("Door", False, False, db, tr))
                 Assert.False(result.IsValid)
                 said &= CommandLine(Sub() CBoxToolsCAD.insertBlockRef("Nowhere", bench, New Point3d(0, 0, 0), 0, New Scale3d(1), ObjectId.Null, True, True, db, tr))
