@@ -125,7 +125,7 @@ Public Class CBoxToolsCAD
                         ' cut off before the directory is checked.
                         If searchDirectory_rg.EndsWith("...") Then
                             searchopt = FileIO.SearchOption.SearchAllSubDirectories
-                            searchDirectory_rg = Left(strDirectory, strDirectory.Length - 3)
+                            searchDirectory_rg = Left(searchDirectory_rg, searchDirectory_rg.Length - 3)
                         End If
 
                         If searchDirectory_rg.Trim.Length > 0 AndAlso
@@ -182,7 +182,7 @@ Public Class CBoxToolsCAD
         If Not String.IsNullOrEmpty(BlockName) Then
             Dim BLName As String = BlockName.Trim
             If BLName.ToUpper.EndsWith(".DWG") Then
-                BLName = Left(BLName, BLName.Length - 4)
+                BLName = TORTERIOTools.TORTERIOString.TORTERIO_StringPart(Left(BLName, BLName.Length - 4).Replace("\", "/"), -1, "/")
             End If
 
             'try finding blockdef in actual drawing
@@ -257,7 +257,7 @@ Public Class CBoxToolsCAD
                         Dim searchopt As Microsoft.VisualBasic.FileIO.SearchOption = FileIO.SearchOption.SearchTopLevelOnly
                         If searchDirectory_rg.EndsWith("...") Then
                             searchopt = FileIO.SearchOption.SearchAllSubDirectories
-                            searchDirectory_rg = Left(strDirectory, strDirectory.Length - 3)
+                            searchDirectory_rg = Left(searchDirectory_rg, searchDirectory_rg.Length - 3)
                         End If
 
                         If searchDirectory_rg.Trim.Length > 0 AndAlso

@@ -49,7 +49,7 @@ Public Class CadTests
         Dim source As String = WriteDrawing(dir, "source.dwg", "BLOCK|Lamp")
         Dim bench As String = WriteDrawing(dir, "Bench.dwg")
         Dim tree As String = WriteDrawing(dir, "lib/trees/Tree.DWG")
-        CBoxToolsCAD.Settings_PathsToBlocks = IO.Path.Combine(dir, "lib") & "..."
+        CBoxToolsCAD.Settings_PathsToBlocks = dir & "; " & IO.Path.Combine(dir, "lib") & "..."
         Assert.Equal(";Window", CBoxToolsCAD.findBlockByName("Window", True, True))
         Assert.Equal(bench & ";", CBoxToolsCAD.findBlockByName(bench, True, True))
         Assert.Equal(source & ";Lamp", CBoxToolsCAD.findBlockByName("Lamp", True, True, source))
@@ -73,8 +73,8 @@ Public Class CadTests
 
     <Fact>
     Public Sub InsertBlockRef_ImportsTheDefinitionAndPlacesItsAttributes()
-        WriteDrawing(dir, "blocks/Tree.DWG", "ATTDEF|*Model_Space|SPECIES|0,2,0")
-        CBoxToolsCAD.Settings_PathsToBlocks = IO.Path.Combine(dir, "blocks")
+        WriteDrawing(dir, "blocks/trees/Tree.DWG", "ATTDEF|*Model_Space|SPECIES|0,2,0")
+        CBoxToolsCAD.Settings_PathsToBlocks = dir & "; " & IO.Path.Combine(dir, "blocks") & "..."
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             Dim space As BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getBlockDef(tr, db, BlockTableRecord.ModelSpace, OpenMode.ForRead)
             Dim walls As ObjectId = CBoxToolsCAD.createLayer(tr, db, "Walls", False)
@@ -99,26 +99,27 @@ Public Class CadTests
 
     <Fact>
     Public Sub GetBlockDefByBlockName_TakesAFileAndReportsWhatIsNotFound()
-        WriteDrawing(dir, "Bench.dwg", "ATTDEF|*Model_Space|SEAT|1,1,0")
-        Dim cwd As String = Environment.CurrentDirectory
-        Environment.CurrentDirectory = dir
-        Try
-            Using tr As Transaction = db.TransactionManager.StartTransaction()
-                Dim bench As BlockTableRecord = CType(tr.GetObject(CBoxToolsCAD.getBlockDefByBlockName("Bench.dwg", False, False, db, tr), OpenMode.ForRead), BlockTableRecord)
-                Assert.Equal("Bench", bench.Name)
-                Assert.Single(bench.Cast(Of ObjectId))
-                Assert.Equal(bench.ObjectId, CBoxToolsCAD.getBlockDefByBlockName("Bench", False, False, db, tr))
-                Dim result As ObjectId = ObjectId.Null
-                Dim said As String = CommandLine(Sub() result = CBoxToolsCAD.getBlockDefByBlockName("Door", False, False, db, tr))
-                Assert.False(result.IsValid)
-                said &= CommandLine(Sub() CBoxToolsCAD.insertBlockRef("Nowhere", bench, New Point3d(0, 0, 0), 0, New Scale3d(1), ObjectId.Null, True, True, db, tr))
-                said &= CommandLine(Sub() CBoxToolsCAD.getBlockDefByBlockName("", True, True, db, tr))
-                Assert.Contains("Blockdefinition not found", said)
-                Assert.Contains("CriticalError: No blockname defined.", said)
-            End Using
-        Finally
-            Environment.CurrentDirectory = cwd
-        End Try
+        Dim file As String = WriteDrawing(dir, "Bench.dwg", "ATTDEF|*Model_Space|SEAT|1,1,0")
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            Dim space As BlockTableRecord = TORTERIOAcadConn.TORTERIOAcTools.getBlockDef(tr, db, BlockTableRecord.ModelSpace, OpenMode.ForRead)
+            Dim ref As BlockReference = CType(tr.GetObject(CBoxToolsCAD.insertBlockRef(file, space, New Point3d(10, 5, 0), 0, New Scale3d(1), ObjectId.Null, False, False, db, tr), OpenMode.ForRead), BlockReference)
+            Dim bench As BlockTableRecord = CType(tr.GetObject(ref.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
+            Assert.Equal("Bench", bench.Name)
+            Dim seat As AttributeReference = CType(tr.GetObject(ref.AttributeCollection.Cast(Of ObjectId).Single, OpenMode.ForRead), AttributeReference)
+            Assert.Equal(11.0, seat.Position.X, 9)
+            Assert.Equal(6.0, seat.Position.Y, 9)
+            WriteDrawing(dir, "Bench.dwg", "ATTDEF|*Model_Space|SEAT|1,1,0", "ATTDEF|*Model_Space|BACK|0,2,0")
+            Assert.Equal(bench.ObjectId, CBoxToolsCAD.getBlockDefByBlockName(file, False, False, db, tr))
+            Assert.Single(bench.Cast(Of ObjectId))
+            Assert.Equal(bench.ObjectId, CBoxToolsCAD.getBlockDefByBlockName("Bench", False, False, db, tr))
+            Dim result As ObjectId = ObjectId.Null
+            Dim said As String = CommandLine(Sub() result = CBoxToolsCAD.getBlockDefByBlockName("Door", False, False, db, tr))
+            Assert.False(result.IsValid)
+            said &= CommandLine(Sub() CBoxToolsCAD.insertBlockRef("Nowhere", bench, New Point3d(0, 0, 0), 0, New Scale3d(1), ObjectId.Null, True, True, db, tr))
+            said &= CommandLine(Sub() CBoxToolsCAD.getBlockDefByBlockName("", True, True, db, tr))
+            Assert.Contains("Blockdefinition not found", said)
+            Assert.Contains("CriticalError: No blockname defined.", said)
+        End Using
     End Sub
 
     <Fact>
