@@ -1537,9 +1537,7 @@ Public Class CBoxToolsCAD
                         If Not retCached Then
                             ' A re-read starts from empty lists, so names gone from the file are gone from the cache.
                             mySharedInstance = New TemplateDrawingInfo
-                            If Not mySharedInstance Is Nothing Then
-                                retCached = mySharedInstance.fillCache(TemplateDwgName)
-                            End If
+                            retCached = mySharedInstance.fillCache(TemplateDwgName)
                         End If
 
                     End If
