@@ -177,9 +177,12 @@ Public Class WriteDoc
                                         WriteImage(wordDoc, reportElement.Body, reportElement.Screenshot, reportElement.Handle, reportElement.HandleLnk, reportElement.ScreenshotSizePercent)
                                     End If
                                 End If
-                                ' Results are appended in ReportElements order. Results that
+                                ' Results are appended in ReportElements order to the document's
+                                ' one body, before its closing section properties. Results that
                                 ' produced no body (no element or no data) are left out.
-                                wordDoc.Append(reportElement.Body)
+                                For Each child As OpenXmlElement In reportElement.Body.ChildElements
+                                    docBody.InsertBefore(child.CloneNode(True), docBody.GetFirstChild(Of SectionProperties)())
+                                Next
                             End If
 
                         End If

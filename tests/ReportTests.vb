@@ -56,6 +56,7 @@ Public Class ReportTests
         Using doc As WordprocessingDocument = WordprocessingDocument.Open(report, False)
             Dim main As MainDocumentPart = doc.MainDocumentPart
             Dim text As List(Of String) = Texts(main.Document)
+            Assert.Equal(text, Texts(main.Document.Body))
             Assert.Equal({"Check A", "Doors without number", "Fehler!"}, text.Take(3))
             Assert.Contains("und 2 weitere", text)
             Assert.Contains("Handle: 1A", text)
