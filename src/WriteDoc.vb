@@ -586,7 +586,7 @@ Public Class WriteDoc
                     cellRun.Append(New Text(txt))
                     tr2.Append(tc2)
                     ' Add blanks to end of this row
-                    For iword = 1 To table.Columns.Count - 1
+                    For iword = 1 To table.Columns.Cast(Of DataColumn).Count(Function(c) Not c.ColumnName.ToLower.StartsWith("lnk_")) - 1
                         ' Each continuation cell gets the empty paragraph a cell must contain, and
                         ' cell properties that continue the merge started by tc2 rather than
                         ' restarting it.
