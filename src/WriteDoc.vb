@@ -158,6 +158,7 @@ Public Class WriteDoc
             Dim mainPart As MainDocumentPart = MyDocument.MainDocumentPart
             wordDoc = mainPart.Document
             Dim docBody As Body = wordDoc.Body
+            Dim docSectionProperties As SectionProperties = docBody.GetFirstChild(Of SectionProperties)()
             ' Hinzufügen eventueller Reportelements
             If Not CBoxBase.ReportElements Is Nothing Then
                 If CBoxBase.ReportElements.Count > 0 Then
@@ -181,7 +182,7 @@ Public Class WriteDoc
                                 ' one body, before its closing section properties. Results that
                                 ' produced no body (no element or no data) are left out.
                                 For Each child As OpenXmlElement In reportElement.Body.ChildElements
-                                    docBody.InsertBefore(child.CloneNode(True), docBody.GetFirstChild(Of SectionProperties)())
+                                    docBody.InsertBefore(child.CloneNode(True), docSectionProperties)
                                 Next
                             End If
 
