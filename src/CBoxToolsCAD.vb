@@ -1893,8 +1893,6 @@ Public Class CBoxToolsCAD
                                                       "1.06", "1.20", "1.40", "1.58", "2.00", "2.11"
                                                       }
 
-            Private pColl As Microsoft.VisualBasic.Collection
-
             'Combobox is not editable, just pick-list.
             Public Overloads Overrides Function GetStandardValuesSupported(context As ITypeDescriptorContext) As Boolean
                 Return True
@@ -1916,12 +1914,10 @@ Public Class CBoxToolsCAD
                                                             culture As System.Globalization.CultureInfo,
                                                             value As Object) As Object
                 Dim retLineWght As LineWeight = LineWeight.ByLayer
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pLineWeightsToUse.GetLowerBound(0) To pLineWeightsToUse.GetUpperBound(0)
                     If pLineWeightsToShow(ictr) = CType(value, String) Then
                         retLineWght = pLineWeightsToUse(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -1935,14 +1931,12 @@ Public Class CBoxToolsCAD
                                                           culture As System.Globalization.CultureInfo,
                                                           value As Object, destinationType As Type) As Object
                 Dim retLineWghtSTR As String = "ByLayer"
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pLineWeightsToUse.GetLowerBound(0) To pLineWeightsToUse.GetUpperBound(0)
                     ' Values are compared numerically against the enum entries. An unmatched value
                     ' is shown as "ByLayer".
                     If pLineWeightsToUse(ictr) = Val(value) Then
                         retLineWghtSTR = pLineWeightsToShow(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -1972,8 +1966,6 @@ Public Class CBoxToolsCAD
                                                          }
             Private pDwgVersionsToShow() As String = {"Neueste", "2013-dwg", "2010-dwg", "2007-dwg", "2000-dwg"}
 
-            Private pColl As Microsoft.VisualBasic.Collection
-
             'Combobox is not editable, just pick-list.
             Public Overloads Overrides Function GetStandardValuesSupported(context As ITypeDescriptorContext) As Boolean
                 Return True
@@ -1995,12 +1987,10 @@ Public Class CBoxToolsCAD
 
                 ' Unknown text converts to AC1032, the first entry.
                 Dim retFileFormat As DwgVersion = DwgVersion.AC1032
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pDwgVersionsToUse.GetLowerBound(0) To pDwgVersionsToUse.GetUpperBound(0)
                     If pDwgVersionsToShow(ictr) = CType(value, String) Then
                         retFileFormat = pDwgVersionsToUse(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -2014,12 +2004,10 @@ Public Class CBoxToolsCAD
                                                           value As Object, destinationType As Type) As Object
 
                 Dim retFileFormatSTR As String = "ByLayer"
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pDwgVersionsToUse.GetLowerBound(0) To pDwgVersionsToUse.GetUpperBound(0)
                     If pDwgVersionsToUse(ictr) = Val(value) Then
                         retFileFormatSTR = pDwgVersionsToShow(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -2044,8 +2032,6 @@ Public Class CBoxToolsCAD
             Private pOptionsToUse() As PathOption = {PathOption.AbsolutePath, PathOption.RelativePath}
             Private pOptionsToShow() As String = {"absolut", "relativ"}
 
-            Private pColl As Microsoft.VisualBasic.Collection
-
             'Combobox is not editable, just pick-list.
             Public Overloads Overrides Function GetStandardValuesSupported(context As ITypeDescriptorContext) As Boolean
                 Return True
@@ -2065,12 +2051,10 @@ Public Class CBoxToolsCAD
                                                             culture As System.Globalization.CultureInfo,
                                                             value As Object) As Object
                 Dim retServiceType As PathOption = PathOption.AbsolutePath
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pOptionsToUse.GetLowerBound(0) To pOptionsToUse.GetUpperBound(0)
                     If pOptionsToShow(ictr) = CType(value, String) Then
                         retServiceType = pOptionsToUse(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -2084,12 +2068,10 @@ Public Class CBoxToolsCAD
                                                           value As Object, destinationType As Type) As Object
 
                 Dim retConnectorTypeSTR As String = "ByLayer"
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pOptionsToUse.GetLowerBound(0) To pOptionsToUse.GetUpperBound(0)
                     If pOptionsToUse(ictr) = Val(value) Then
                         retConnectorTypeSTR = pOptionsToShow(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -2120,8 +2102,6 @@ Public Class CBoxToolsCAD
                                                        "Middle-Left", "Middle-Centered", "Middle-Right",
                                                        "Upper-Left", "Upper-Centered", "Upper-Right"}
 
-            Private pColl As Microsoft.VisualBasic.Collection
-
             'Combobox is not editable, just pick-list.
             Public Overloads Overrides Function GetStandardValuesSupported(context As ITypeDescriptorContext) As Boolean
                 Return True
@@ -2141,7 +2121,6 @@ Public Class CBoxToolsCAD
                                                             culture As System.Globalization.CultureInfo,
                                                             value As Object) As Object
                 Dim retServiceType As String = ""
-                Dim FOUND As Boolean = False
 
                 ' The display language is chosen on every call. If LanguageCodeShort changes
                 ' between display and entry, the text no longer matches and converts to "".
@@ -2153,7 +2132,6 @@ Public Class CBoxToolsCAD
                 For ictr As Integer = pAlignmentsToUse.GetLowerBound(0) To pAlignmentsToUse.GetUpperBound(0)
                     If ShowArr(ictr) = CType(value, String) Then
                         retServiceType = pAlignmentsToUse(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -2168,7 +2146,6 @@ Public Class CBoxToolsCAD
 
                 ' A code that is not in the list is shown as the text for "LL".
                 Dim retConnectorTypeSTR As String = "LL"
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pAlignmentsToUse.GetLowerBound(0) To pAlignmentsToUse.GetUpperBound(0)
                     If pAlignmentsToUse(ictr) = CType(value, String) Then
@@ -2177,7 +2154,6 @@ Public Class CBoxToolsCAD
                         Else
                             retConnectorTypeSTR = pAlignmentsToShowEN(ictr)
                         End If
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -2206,8 +2182,6 @@ Public Class CBoxToolsCAD
             Private pValuesToShowEN() As String = {"Layer", "Blocks", "Linetypes", "Textstyles", "Dimensionstyles", "Reg-Apps",
                                                    "Views", "UCS", "Groups", "Layouts", "Materials", "MLeaderStyles", "Multiline-Styles"}
 
-            Private pColl As Microsoft.VisualBasic.Collection
-
             'Combobox is not editable, just pick-list.
             Public Overloads Overrides Function GetStandardValuesSupported(context As ITypeDescriptorContext) As Boolean
                 Return True
@@ -2227,7 +2201,6 @@ Public Class CBoxToolsCAD
                                                             culture As System.Globalization.CultureInfo,
                                                             value As Object) As Object
                 Dim retServiceType As String = ""
-                Dim FOUND As Boolean = False
 
                 Dim ShowArr() As String = pValuesToShowEN
                 If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
@@ -2237,7 +2210,6 @@ Public Class CBoxToolsCAD
                 For ictr As Integer = pValuesToUse.GetLowerBound(0) To pValuesToUse.GetUpperBound(0)
                     If ShowArr(ictr) = CType(value, String) Then
                         retServiceType = pValuesToUse(ictr)
-                        FOUND = True
                         Exit For
                     End If
                 Next
@@ -2251,7 +2223,6 @@ Public Class CBoxToolsCAD
                                                           value As Object, destinationType As Type) As Object
 
                 Dim retConnectorTypeSTR As String = ""
-                Dim FOUND As Boolean = False
 
                 For ictr As Integer = pValuesToUse.GetLowerBound(0) To pValuesToUse.GetUpperBound(0)
                     If pValuesToUse(ictr) = CType(value, String) Then
@@ -2260,7 +2231,6 @@ Public Class CBoxToolsCAD
                         Else
                             retConnectorTypeSTR = pValuesToShowEN(ictr)
                         End If
-                        FOUND = True
                         Exit For
                     End If
                 Next
