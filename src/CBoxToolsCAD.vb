@@ -905,13 +905,13 @@ Public Class CBoxToolsCAD
 
         If Not DB Is Nothing Then
             Try
-                Dim myPropColl As Reflection.PropertyInfo = DB.GetType.GetProperty(SymbTableID_PropName,
+                Dim myPropInfo As Reflection.PropertyInfo = DB.GetType.GetProperty(SymbTableID_PropName,
                                                                                    Reflection.BindingFlags.IgnoreCase Or
                                                                                    Reflection.BindingFlags.Instance Or
                                                                                    Reflection.BindingFlags.Public
                                                                                    )
-                If myPropColl IsNot Nothing Then
-                    Dim myObjID As ObjectId = CType(myPropColl.GetValue(DB, Nothing), ObjectId)
+                If myPropInfo IsNot Nothing Then
+                    Dim myObjID As ObjectId = CType(myPropInfo.GetValue(DB, Nothing), ObjectId)
 
                     retSymbTableID = myObjID
                 End If
@@ -936,13 +936,13 @@ Public Class CBoxToolsCAD
 
         If Not DB Is Nothing Then
             Try
-                Dim myPropColl As Reflection.PropertyInfo = DB.GetType.GetProperty(DictionaryIDPropName,
+                Dim myPropInfo As Reflection.PropertyInfo = DB.GetType.GetProperty(DictionaryIDPropName,
                                                                                    Reflection.BindingFlags.IgnoreCase Or
                                                                                    Reflection.BindingFlags.Instance Or
                                                                                    Reflection.BindingFlags.Public
                                                                                    )
-                If myPropColl IsNot Nothing Then
-                    Dim myObjID As ObjectId = CType(myPropColl.GetValue(DB, Nothing), ObjectId)
+                If myPropInfo IsNot Nothing Then
+                    Dim myObjID As ObjectId = CType(myPropInfo.GetValue(DB, Nothing), ObjectId)
                     ' Unlike getSymbTableID, an erased or invalid dictionary id is turned into
                     ' ObjectId.Null here.
                     If myObjID.IsValid AndAlso Not myObjID.IsErased Then
@@ -1427,74 +1427,74 @@ Public Class CBoxToolsCAD
         Private Shared mySharedInstance As TemplateDrawingInfo
 
         Public Shared Function findBlockNameInTemplate(ByVal TemplateDwgName As String, ByVal BlockName As String) As Handle
-            Dim retLayerHandle As New Handle
+            Dim retHandle As New Handle
 
             If isInCache(TemplateDwgName) Then
                 If Not mySharedInstance Is Nothing Then
-                    retLayerHandle = mySharedInstance.findNameInTable(BlockName, mySharedInstance.pBlockTableRecords)
+                    retHandle = mySharedInstance.findNameInTable(BlockName, mySharedInstance.pBlockTableRecords)
                 End If
             Else
                 'error - template file not found
             End If
 
-            Return retLayerHandle
+            Return retHandle
         End Function
 
 
         Public Shared Function findLayerNameInTemplate(ByVal TemplateDwgName As String, ByVal LayerName As String) As Handle
-            Dim retLayerHandle As New Handle
+            Dim retHandle As New Handle
 
             If isInCache(TemplateDwgName) Then
                 If Not mySharedInstance Is Nothing Then
-                    retLayerHandle = mySharedInstance.findNameInTable(LayerName, mySharedInstance.pLayerTableRecords)
+                    retHandle = mySharedInstance.findNameInTable(LayerName, mySharedInstance.pLayerTableRecords)
                 End If
             Else
                 'error - template file not found
             End If
 
-            Return retLayerHandle
+            Return retHandle
         End Function
 
         Public Shared Function findLinetypeNameInTemplate(ByVal TemplateDwgName As String, ByVal LinetypeName As String) As Handle
-            Dim retLayerHandle As New Handle
+            Dim retHandle As New Handle
 
             If isInCache(TemplateDwgName) Then
                 If Not mySharedInstance Is Nothing Then
-                    retLayerHandle = mySharedInstance.findNameInTable(LinetypeName, mySharedInstance.pLineTypeTableRecords)
+                    retHandle = mySharedInstance.findNameInTable(LinetypeName, mySharedInstance.pLineTypeTableRecords)
                 End If
             Else
                 'error - template file not found
             End If
 
-            Return retLayerHandle
+            Return retHandle
         End Function
 
         Public Shared Function findTextstyleNameInTemplate(ByVal TemplateDwgName As String, ByVal TextstyleName As String) As Handle
-            Dim retLayerHandle As New Handle
+            Dim retHandle As New Handle
 
             If isInCache(TemplateDwgName) Then
                 If Not mySharedInstance Is Nothing Then
-                    retLayerHandle = mySharedInstance.findNameInTable(TextstyleName, mySharedInstance.pTextStyleTableRecords)
+                    retHandle = mySharedInstance.findNameInTable(TextstyleName, mySharedInstance.pTextStyleTableRecords)
                 End If
             Else
                 'error - template file not found
             End If
 
-            Return retLayerHandle
+            Return retHandle
         End Function
 
         Public Shared Function findDimensionstyleNameInTemplate(ByVal TemplateDwgName As String, ByVal DimensionstyleName As String) As Handle
-            Dim retLayerHandle As New Handle
+            Dim retHandle As New Handle
 
             If isInCache(TemplateDwgName) Then
                 If Not mySharedInstance Is Nothing Then
-                    retLayerHandle = mySharedInstance.findNameInTable(DimensionstyleName, mySharedInstance.pDimensionStyleTableRecords)
+                    retHandle = mySharedInstance.findNameInTable(DimensionstyleName, mySharedInstance.pDimensionStyleTableRecords)
                 End If
             Else
                 'error - template file not found
             End If
 
-            Return retLayerHandle
+            Return retHandle
         End Function
 
         ''' <summary>
@@ -2050,16 +2050,16 @@ Public Class CBoxToolsCAD
             Public Overloads Overrides Function ConvertFrom(context As ITypeDescriptorContext,
                                                             culture As System.Globalization.CultureInfo,
                                                             value As Object) As Object
-                Dim retServiceType As PathOption = PathOption.AbsolutePath
+                Dim retPathOption As PathOption = PathOption.AbsolutePath
 
                 For ictr As Integer = pOptionsToUse.GetLowerBound(0) To pOptionsToUse.GetUpperBound(0)
                     If pOptionsToShow(ictr) = CType(value, String) Then
-                        retServiceType = pOptionsToUse(ictr)
+                        retPathOption = pOptionsToUse(ictr)
                         Exit For
                     End If
                 Next
 
-                Return retServiceType
+                Return retPathOption
 
             End Function
 
@@ -2067,16 +2067,16 @@ Public Class CBoxToolsCAD
                                                           culture As System.Globalization.CultureInfo,
                                                           value As Object, destinationType As Type) As Object
 
-                Dim retConnectorTypeSTR As String = "ByLayer"
+                Dim retPathOptionSTR As String = "ByLayer"
 
                 For ictr As Integer = pOptionsToUse.GetLowerBound(0) To pOptionsToUse.GetUpperBound(0)
                     If pOptionsToUse(ictr) = Val(value) Then
-                        retConnectorTypeSTR = pOptionsToShow(ictr)
+                        retPathOptionSTR = pOptionsToShow(ictr)
                         Exit For
                     End If
                 Next
 
-                Return retConnectorTypeSTR
+                Return retPathOptionSTR
 
             End Function
 
@@ -2120,7 +2120,7 @@ Public Class CBoxToolsCAD
             Public Overloads Overrides Function ConvertFrom(context As ITypeDescriptorContext,
                                                             culture As System.Globalization.CultureInfo,
                                                             value As Object) As Object
-                Dim retServiceType As String = ""
+                Dim retAlignment As String = ""
 
                 ' The display language is chosen on every call. If LanguageCodeShort changes
                 ' between display and entry, the text no longer matches and converts to "".
@@ -2131,12 +2131,12 @@ Public Class CBoxToolsCAD
 
                 For ictr As Integer = pAlignmentsToUse.GetLowerBound(0) To pAlignmentsToUse.GetUpperBound(0)
                     If ShowArr(ictr) = CType(value, String) Then
-                        retServiceType = pAlignmentsToUse(ictr)
+                        retAlignment = pAlignmentsToUse(ictr)
                         Exit For
                     End If
                 Next
 
-                Return retServiceType
+                Return retAlignment
 
             End Function
 
@@ -2145,20 +2145,20 @@ Public Class CBoxToolsCAD
                                                           value As Object, destinationType As Type) As Object
 
                 ' A code that is not in the list is shown as the text for "LL".
-                Dim retConnectorTypeSTR As String = "LL"
+                Dim retAlignmentSTR As String = "LL"
 
                 For ictr As Integer = pAlignmentsToUse.GetLowerBound(0) To pAlignmentsToUse.GetUpperBound(0)
                     If pAlignmentsToUse(ictr) = CType(value, String) Then
                         If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                            retConnectorTypeSTR = pAlignmentsToShowDE(ictr)
+                            retAlignmentSTR = pAlignmentsToShowDE(ictr)
                         Else
-                            retConnectorTypeSTR = pAlignmentsToShowEN(ictr)
+                            retAlignmentSTR = pAlignmentsToShowEN(ictr)
                         End If
                         Exit For
                     End If
                 Next
 
-                Return retConnectorTypeSTR
+                Return retAlignmentSTR
 
             End Function
 
@@ -2200,7 +2200,7 @@ Public Class CBoxToolsCAD
             Public Overloads Overrides Function ConvertFrom(context As ITypeDescriptorContext,
                                                             culture As System.Globalization.CultureInfo,
                                                             value As Object) As Object
-                Dim retServiceType As String = ""
+                Dim retSymbolTable As String = ""
 
                 Dim ShowArr() As String = pValuesToShowEN
                 If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
@@ -2209,12 +2209,12 @@ Public Class CBoxToolsCAD
 
                 For ictr As Integer = pValuesToUse.GetLowerBound(0) To pValuesToUse.GetUpperBound(0)
                     If ShowArr(ictr) = CType(value, String) Then
-                        retServiceType = pValuesToUse(ictr)
+                        retSymbolTable = pValuesToUse(ictr)
                         Exit For
                     End If
                 Next
 
-                Return retServiceType
+                Return retSymbolTable
 
             End Function
 
@@ -2222,20 +2222,20 @@ Public Class CBoxToolsCAD
                                                           culture As System.Globalization.CultureInfo,
                                                           value As Object, destinationType As Type) As Object
 
-                Dim retConnectorTypeSTR As String = ""
+                Dim retSymbolTableSTR As String = ""
 
                 For ictr As Integer = pValuesToUse.GetLowerBound(0) To pValuesToUse.GetUpperBound(0)
                     If pValuesToUse(ictr) = CType(value, String) Then
                         If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                            retConnectorTypeSTR = pValuesToShowDE(ictr)
+                            retSymbolTableSTR = pValuesToShowDE(ictr)
                         Else
-                            retConnectorTypeSTR = pValuesToShowEN(ictr)
+                            retSymbolTableSTR = pValuesToShowEN(ictr)
                         End If
                         Exit For
                     End If
                 Next
 
-                Return retConnectorTypeSTR
+                Return retSymbolTableSTR
 
             End Function
 
