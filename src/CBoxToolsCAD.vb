@@ -911,9 +911,7 @@ Public Class CBoxToolsCAD
                                                                                    Reflection.BindingFlags.Public
                                                                                    )
                 If myPropInfo IsNot Nothing Then
-                    Dim myObjID As ObjectId = CType(myPropInfo.GetValue(DB, Nothing), ObjectId)
-
-                    retSymbTableID = myObjID
+                    retSymbTableID = CType(myPropInfo.GetValue(DB, Nothing), ObjectId)
                 End If
 
             Catch ex As Exception
@@ -1367,7 +1365,7 @@ Public Class CBoxToolsCAD
                 CType(TrAct.GetObject(layerID, OpenMode.ForWrite), LayerTableRecord).IsLocked = False
                 ' Names are recorded as they are read, so reLockLayers can find them again. A
                 ' layer renamed in between will not be relocked.
-                retVal.Add(CType(currLayer, SymbolTableRecord).Name)
+                retVal.Add(currLayer.Name)
             End If
         Next
 
@@ -1385,7 +1383,7 @@ Public Class CBoxToolsCAD
         For Each layerID As ObjectId In acadLayerTab
             Dim currLayer As LayerTableRecord
             currLayer = TrAct.GetObject(layerID, OpenMode.ForRead)
-            If LockedLayers.Contains(CType(currLayer, SymbolTableRecord).Name) = True Then
+            If LockedLayers.Contains(currLayer.Name) = True Then
                 CType(TrAct.GetObject(layerID, OpenMode.ForWrite), LayerTableRecord).IsLocked = True
             End If
         Next
