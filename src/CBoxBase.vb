@@ -124,13 +124,13 @@ Imports System.Xml.Serialization
     <Browsable(False), XmlIgnore(), Category("Global")>
     Public Overridable ReadOnly Property TreeNodeBackgroundColor() As Color
         Get
-            Dim d As Color
+            Dim retCol As Color
             If UserDef_FunctionEnabled Then
-                d = pTreeNodeColor_FunctionEnabledBackground
+                retCol = pTreeNodeColor_FunctionEnabledBackground
             Else
-                d = pTreeNodeColor_FunctionDisabledBackground
+                retCol = pTreeNodeColor_FunctionDisabledBackground
             End If
-            Return d
+            Return retCol
         End Get
     End Property
 
@@ -280,10 +280,10 @@ Imports System.Xml.Serialization
             Return pUserDef_FunctionTreeIconImageSmall
         End Get
         Set(value As Image)
-            Dim i As Image = pUserDef_FunctionTreeIconImageSmall
+            Dim oldImage As Image = pUserDef_FunctionTreeIconImageSmall
             pUserDef_FunctionTreeIconImageSmall = value
             ' Raised on every set, even when the same image is assigned again.
-            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", i, pUserDef_FunctionTreeIconImageSmall)
+            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", oldImage, pUserDef_FunctionTreeIconImageSmall)
         End Set
     End Property
 
@@ -298,9 +298,9 @@ Imports System.Xml.Serialization
             Return pUserDef_FunctionTreeIconImageLarge
         End Get
         Set(value As Image)
-            Dim i As Image = pUserDef_FunctionTreeIconImageLarge
+            Dim oldImage As Image = pUserDef_FunctionTreeIconImageLarge
             pUserDef_FunctionTreeIconImageLarge = value
-            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", i, pUserDef_FunctionTreeIconImageLarge)
+            RaiseEvent ValuesChanged("UserDef_FunctionTreeIconImage", oldImage, pUserDef_FunctionTreeIconImageLarge)
         End Set
     End Property
 
@@ -314,10 +314,10 @@ Imports System.Xml.Serialization
             Return pUserDef_RibbonIconSizeLarge
         End Get
         Set(value As Boolean)
-            Dim i As Boolean = pUserDef_RibbonIconSizeLarge
+            Dim oldValue As Boolean = pUserDef_RibbonIconSizeLarge
             pUserDef_RibbonIconSizeLarge = value
             ' Raised on every set, even when the value does not change.
-            RaiseEvent ValuesChanged("UserDef_RibbonIconSizeLarge", i, pUserDef_RibbonIconSizeLarge)
+            RaiseEvent ValuesChanged("UserDef_RibbonIconSizeLarge", oldValue, pUserDef_RibbonIconSizeLarge)
         End Set
     End Property
 
@@ -336,9 +336,9 @@ Imports System.Xml.Serialization
             ' The icons folder is looked up once per process, relative to the application
             ' directory. If it is missing then, it is never retried.
             If pRibbonIconsFolderEvaluated = False Then
-                Dim f As String = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, "..\ICONS")
-                If My.Computer.FileSystem.DirectoryExists(f) Then
-                    pRibbonIconsFolder = f
+                Dim iconsFolder As String = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, "..\ICONS")
+                If My.Computer.FileSystem.DirectoryExists(iconsFolder) Then
+                    pRibbonIconsFolder = iconsFolder
                     pRibbonIconsFolderValid = True
                 End If
                 pRibbonIconsFolderEvaluated = True
@@ -347,9 +347,9 @@ Imports System.Xml.Serialization
                 ' Example: class TORTERIO.CBox.AcScriptObjects_Line gives LINE, so the files
                 ' looked for are CBOX_LINE_16x16.png and CBOX_LINE_32x32.png. The upper-casing
                 ' makes the prefix match case-insensitive.
-                Dim f As String = DrawFuncClass.ToUpper.Replace("TORTERIO.CBOX.ACSCRIPTOBJECTS_", "")
-                Dim f16 As String = My.Computer.FileSystem.CombinePath(pRibbonIconsFolder, "CBOX_" & f & "_16x16.png")
-                Dim f32 As String = My.Computer.FileSystem.CombinePath(pRibbonIconsFolder, "CBOX_" & f & "_32x32.png")
+                Dim iconName As String = DrawFuncClass.ToUpper.Replace("TORTERIO.CBOX.ACSCRIPTOBJECTS_", "")
+                Dim f16 As String = My.Computer.FileSystem.CombinePath(pRibbonIconsFolder, "CBOX_" & iconName & "_16x16.png")
+                Dim f32 As String = My.Computer.FileSystem.CombinePath(pRibbonIconsFolder, "CBOX_" & iconName & "_32x32.png")
                 ' Both sizes must exist. If either is missing, the filename stays empty and is not
                 ' looked up again for this instance.
                 If My.Computer.FileSystem.FileExists(My.Computer.FileSystem.CombinePath(pRibbonIconsFolder, f16)) _

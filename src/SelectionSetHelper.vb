@@ -33,11 +33,11 @@ Public Class SelectionSetHelper
                 ' larger array.
                 pCBoxSelectionIDs = ObjIDs
             Else
-                Dim loc1 As Integer = pCBoxSelectionIDs.GetLength(0)
+                Dim locStoredCount As Integer = pCBoxSelectionIDs.GetLength(0)
                 ' Example: 3 stored plus 2 added gives upper bound 4 (5 items), and the copy
                 ' starts at index 3. Duplicates are kept.
-                ReDim Preserve pCBoxSelectionIDs(loc1 + ObjIDs.Length - 1)
-                ObjIDs.CopyTo(pCBoxSelectionIDs, loc1)
+                ReDim Preserve pCBoxSelectionIDs(locStoredCount + ObjIDs.Length - 1)
+                ObjIDs.CopyTo(pCBoxSelectionIDs, locStoredCount)
             End If
         End If
         Return locRES

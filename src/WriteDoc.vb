@@ -398,13 +398,13 @@ Public Class WriteDoc
         Dim imageGraphicData As New A.GraphicData(imagePicture) With {.Uri = "http://schemas.openxmlformats.org/drawingml/2006/picture"}
         Dim imageGraphic As New A.Graphic(imageGraphicData)
 
-        Dim element As New DW.Inline(imageExtent, imageEffectExtent, imageDocProperties, frameProperties, imageGraphic) With {.DistanceFromTop = 0UI, _
+        Dim imageInline As New DW.Inline(imageExtent, imageEffectExtent, imageDocProperties, frameProperties, imageGraphic) With {.DistanceFromTop = 0UI, _
                               .DistanceFromBottom = 0UI, _
                               .DistanceFromLeft = 0UI, _
                               .DistanceFromRight = 0UI}
 
-        Dim e As New DocumentFormat.OpenXml.Wordprocessing.Drawing(element)
-        parentElement.AppendChild(Of Paragraph)(New Paragraph(New Run(e)))
+        Dim imageDrawing As New DocumentFormat.OpenXml.Wordprocessing.Drawing(imageInline)
+        parentElement.AppendChild(Of Paragraph)(New Paragraph(New Run(imageDrawing)))
     End Sub
 
     Public Shared Sub WriteNoError(body As Body)
