@@ -587,10 +587,11 @@ Public Class WriteDoc
                     cellRun.Append(New Text(txt))
                     tr2.Append(tc2)
                     ' Add blanks to end of this row
-                    For iword = 1 To table.Columns.Cast(Of DataColumn).Count(Function(c) Not c.ColumnName.ToLower.StartsWith("lnk_")) - 1
-                        ' Each continuation cell gets the empty paragraph a cell must contain, and
-                        ' cell properties that continue the merge started by tc2 rather than
-                        ' restarting it.
+                    For iword = 1 To tr.Elements(Of TableCell)().Count() - 1
+                        ' One continuation cell per header cell after the first, so the merged row
+                        ' spans the shown columns. Each gets the empty paragraph a cell must
+                        ' contain, and cell properties that continue the merge started by tc2
+                        ' rather than restarting it.
                         Dim tcsub = New TableCell(New Paragraph())
                         tcsub.TableCellProperties = New TableCellProperties()
                         ' Continue the merged cell
